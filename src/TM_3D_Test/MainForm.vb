@@ -18,6 +18,7 @@ Namespace TM_3D_Test
 
         Private Sub frmCube_Closed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
             Try
+                SharedState.running = False
             Catch ex As Exception
 
             End Try
@@ -49,6 +50,21 @@ Namespace TM_3D_Test
                 MessageBox.Show(ex.StackTrace)
                 Me.Close()
             End Try
+        End Sub
+
+        Private Const testSeconds As Integer = 10 'Dauer des Tests
+
+        Private Sub main()
+            startTime = Now
+            Do While SharedState.running
+                Try
+                    engine.UpdateFrame()
+                    engine.RenderFrame()
+                Catch ex As Exception
+
+                End Try
+                If Now.Subtract(startTime).TotalSeconds >= testSeconds Then SharedState.running = False
+            Loop
         End Sub
 
     End Class

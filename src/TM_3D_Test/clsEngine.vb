@@ -186,6 +186,42 @@ Namespace TM_3D_Test
             Return True
         End Function
 
+        Private Function Init3DVertices() As Boolean
+            Try
+                p_vbCube = CreateCube(1.0F)
+                p_vbCube2 = CreateCube(3.0F)
+            Catch
+                Return False
+            End Try
+            p_Material.Diffuse = Color.White
+            p_Material.Ambient = Color.White
+            Return True
+        End Function
+
+        Private Function CreateCube(ByVal size As Single) As VertexBuffer
+            ' Ecken je Seite (von aussen im Uhrzeigersinn: oben links, oben rechts, unten rechts, unten links), Bit 0/1/2 = +x/+y/+z
+            Dim faces() As Integer = {2, 3, 1, 0, 7, 6, 4, 5, 6, 2, 0, 4, 3, 7, 5, 1, 6, 7, 3, 2, 5, 4, 0, 1}
+            Dim order() As Integer = {0, 1, 2, 0, 2, 3} ' zwei Dreiecke je Seite
+            Dim tu() As Single = {0, 1, 1, 0}
+            Dim tv() As Single = {0, 0, 1, 1}
+            Dim p(2) As Vector3
+            Dim verts(35) As CustomVertex.PositionNormalTextured
+            For i As Integer = 0 To 35 Step 3
+                For j As Integer = 0 To 2
+                    Dim c As Integer = faces((i \ 6) * 4 + order(i Mod 6 + j))
+                    p(j) = New Vector3(If((c And 1) = 0, -size, size), If((c And 2) = 0, -size, size), If((c And 4) = 0, -size, size))
+                Next
+                Dim n As Vector3 = CalculateVectorSurfaceNormal(p(0), p(1), p(2))
+                For j As Integer = 0 To 2
+                    Dim k As Integer = order(i Mod 6 + j)
+                    verts(i + j) = New CustomVertex.PositionNormalTextured(p(j), n, tu(k), tv(k))
+                Next
+            Next
+            Dim vb As New VertexBuffer(GetType(CustomVertex.PositionNormalTextured), 36, p_D3DDevice, Usage.None, CustomVertex.PositionNormalTextured.Format, Pool.Managed)
+            vb.SetData(verts, 0, LockFlags.None)
+            Return vb
+        End Function
+
         Private Function LoadTextures() As Boolean
             Try
                 Dim Bild As Bitmap
