@@ -231,6 +231,7 @@ Namespace TM_3D_Test
                 Bild.Save(Stream, Imaging.ImageFormat.Bmp)
                 Stream.Position = 0
                 p_CubeTexture = TextureLoader.FromStream(p_D3DDevice, Stream, 256, 256, 1, Usage.None, Format.R5G6B5, Pool.Managed, Filter.Linear, Filter.Linear, 0)
+                Bild.Dispose()
                 Bild = CType(ResManager.GetObject(""), Bitmap)
                 Stream.SetLength(0)
                 Bild.Save(Stream, Imaging.ImageFormat.Bmp)
@@ -328,6 +329,10 @@ Namespace TM_3D_Test
                     .Present()
                 End With
             Catch
+                Try
+                    p_D3DDevice.EndScene() ' nach einem Fehler die Szene beenden, sonst scheitert jedes weitere BeginScene
+                Catch
+                End Try
 
             End Try
         End Sub
