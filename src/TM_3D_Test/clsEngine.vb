@@ -258,21 +258,21 @@ Namespace TM_3D_Test
             End Get
         End Property
 
-        Dim v As Single
+        Dim mAngle As Single
 
-        Dim w As Integer
+        Dim mLastTick As Integer
 
         Public Sub UpdateFrame()
             Try
-                v += CSng((Environment.TickCount - w) / 1000)
-                If (v >= Math.PI * 2) Then
-                    v = 0
+                mAngle += CSng((Environment.TickCount - mLastTick) / 1000)
+                If (mAngle >= Math.PI * 2) Then
+                    mAngle = 0
                 End If
 
                 ' Rotate the cube around 2 axes.  Use the rotation amount
                 'this time period calculated in the code above.
 
-                p_D3DDevice.Transform.World = Matrix.Multiply(Matrix.RotationY(v), Matrix.RotationX(v))
+                p_D3DDevice.Transform.World = Matrix.Multiply(Matrix.RotationY(mAngle), Matrix.RotationX(mAngle))
 
 
                 If (Environment.TickCount - p_LastFPSCheck) >= 1000 Then
@@ -287,7 +287,7 @@ Namespace TM_3D_Test
             Catch
 
             Finally
-                w = Environment.TickCount
+                mLastTick = Environment.TickCount
 
             End Try
         End Sub
