@@ -133,7 +133,7 @@ Namespace TM_3D_Test
                 .Transform.View = Matrix.LookAtLH(New Vector3(0, 0, -9), New Vector3(0, 0, 0), New Vector3(0, 1, 0))
 
                 'Set up the projection matrix
-                .Transform.Projection = Matrix.PerspectiveFovLH(Math.PI / 4, CSng(1.3333334), 1.0F, 100.0F)
+                .Transform.Projection = Matrix.PerspectiveFovLH(Math.PI / 4, 1.3333334F, 1.0F, 100.0F)
 
                 'Initialize the world matrix to a unit matrix
                 .Transform.World = Matrix.Identity()
@@ -248,8 +248,7 @@ Namespace TM_3D_Test
         End Function
 
         Private Function CalculateVectorSurfaceNormal(ByVal v1 As Vector3, ByVal v2 As Vector3, ByVal v3 As Vector3) As Vector3
-            Dim vCalculatedVector As Vector3 = Vector3.Cross(Vector3.Subtract(v2, v1), Vector3.Subtract(v3, v1))
-            Return Vector3.Normalize(vCalculatedVector)
+            Return Vector3.Normalize(Vector3.Cross(Vector3.Subtract(v2, v1), Vector3.Subtract(v3, v1)))
         End Function
 
         Public ReadOnly Property Init() As Boolean
