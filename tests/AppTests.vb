@@ -6,7 +6,7 @@ Imports Xunit
 
 Public Class AppTests
 
-    ' Job 1: the program runs for its test time, then exits with the highest FPS (-1 is 255 to the shell)
+    ' The program runs for its test time, then exits with the highest FPS (-1 is 255 to the shell)
     <Fact()> Public Sub RunEndsByItselfWithMeasuredFPS()
         Dim run As Process = Process.Start(New ProcessStartInfo("mono", """" & IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "App.exe") & """") With {.UseShellExecute = False})
         Assert.True(run.WaitForExit(60000))
@@ -21,7 +21,7 @@ Public Class AppTests
         Assert.Equal(1000, SharedState.FPS)
     End Sub
 
-    ' Job 2: closing the window ends the run and the render thread
+    ' Closing the window ends the run and the render thread
     <Fact()> Public Sub ClosingTheWindowEndsTheRun()
         Dim frm As New MainForm
         frm.Show()
@@ -32,14 +32,14 @@ Public Class AppTests
         Assert.True(t.Join(5000))
     End Sub
 
-    ' Job 3: full screen starts with a colour depth of 16 or 32, not with another
+    ' Full screen starts with a colour depth of 16 or 32, not with another
     <Fact()> Public Sub FullScreenEngineNeedsDepth16Or32()
         Assert.True(New clsEngine(New Form, 640, 480, 16).Init)
         Assert.True(New clsEngine(New Form, 640, 480, 32).Init)
         Assert.False(New clsEngine(New Form, 640, 480, 24).Init)
     End Sub
 
-    ' Job 4: EnableLight switches the three lights and reads them back; another index throws
+    ' EnableLight switches the three lights and reads them back; another index throws
     <Fact()> Public Sub EnableLightSwitchesTheThreeLights()
         Dim engine As New clsEngine(New Form, 640, 480, 32)
         engine(1) = True
